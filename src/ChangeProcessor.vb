@@ -1,0 +1,25 @@
+Friend Class ChangeProcessor
+    Private myChangeProcessor As Inventor.ChangeProcessor = Nothing
+    Private myParentRequest As ChangeRequest = Nothing
+
+    Public Sub New()
+    End Sub
+
+    Public Sub SetParentRequest(parentRequest As ChangeRequest)
+        myParentRequest = parentRequest
+    End Sub
+
+    ''' <summary>
+    ''' SetParentRequest must run first, since myParentRequest starts as Nothing.
+    ''' </summary>
+    Public Sub ChangeProcessorEvents_OnExecute(document As Inventor._Document, context As Inventor.NameValueMap, ByRef succeeded As Boolean)
+        myParentRequest.OnExecute(document, context, succeeded)
+    End Sub
+
+    ''' <summary>
+    ''' The parent disconnects and releases this processor.
+    ''' </summary>
+    Public Sub ChangeProcessorEvents_OnTerminate()
+        myParentRequest.Terminate()
+    End Sub
+End Class
