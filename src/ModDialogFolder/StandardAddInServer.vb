@@ -42,7 +42,7 @@ Namespace ModDialogFolder
             End Try
             ' Created once per activation and handed to every ModOpenDialog built in
             ' OnActivateCommand.
-            myBasic = New Basic
+            myBasic = New Basic(myInventor, AddInClientID())
 
             ' Initialize AddIn members.
             g_inventorApplication = myInventor
@@ -65,6 +65,7 @@ Namespace ModDialogFolder
             AddHandler myInventorEvents.OnNewDocument, AddressOf InventorEvents_OnNewDocument
             AddHandler myInventorEvents.OnOpenDocument, AddressOf InventorEvents_OnOpenDocument
             AddHandler myInventorEvents.OnSaveDocument, AddressOf InventorEvents_OnSaveDocument
+            AddHandler myInventorEvents.OnDocumentChange, AddressOf InventorEvents_OnDocumentChange
 
             ' On first load the ribbon may not be complete yet. OnReady runs the panel creation
             ' again once Inventor reports it is ready.
@@ -78,6 +79,12 @@ Namespace ModDialogFolder
             ' Every file-open dialog now goes through FileUIEvents_OnFileOpenDialog, which cancels
             ' all but one.
             AddHandler myFileUIEvents.OnFileOpenDialog, AddressOf FileUIEvents_OnFileOpenDialog
+
+            ' The commands and their button definitions, which the ribbon panels show.
+            myFolderCmd = New FolderCmd
+            myFolderCmd.CreateButtonDefinition(myBasic, "Dialog Verzeichnis ändern", "NORVALIO:ModDialogFolder:ModDialogFolderCmd", "Verzeichnis des Öffnen-Dialogs ändern", "Setzt das Startverzeichnis des Öffnen-Dialogs auf den Ordner des aktiven Dokuments")
+            myModOpenDlgCmd = New ModOpenDlgCmd
+            myModOpenDlgCmd.CreateButtonDefinition(myBasic, "Öffnen (modifiziert)", "NORVALIO:ModDialogFolder:ModOpenDlgCmd", "Öffnen (modifiziert)", "Öffnet ein Dokument im modifizierten Öffnen-Dialog")
 
             ' If this is the first time the addin has loaded then set up the 
             ' new user interface elements.
@@ -104,7 +111,16 @@ Namespace ModDialogFolder
             RemoveHandler myInventorEvents.OnNewDocument, AddressOf InventorEvents_OnNewDocument
             RemoveHandler myInventorEvents.OnOpenDocument, AddressOf InventorEvents_OnOpenDocument
             RemoveHandler myInventorEvents.OnSaveDocument, AddressOf InventorEvents_OnSaveDocument
+            RemoveHandler myInventorEvents.OnDocumentChange, AddressOf InventorEvents_OnDocumentChange
+            RemoveHandler myInventorEvents.OnReady, AddressOf InventorEvents_OnReady
             myInventorEvents = Nothing ' Release object
+
+            ' Disconnect from the user input and file dialog events
+            RemoveHandler myUserInputEvents.OnActivateCommand, AddressOf UserInputEvents_OnActivateCommand
+            RemoveHandler myUserInputEvents.OnDblClick, AddressOf UserInputEvents_OnDblClick
+            myUserInputEvents = Nothing ' Release object
+            RemoveHandler myFileUIEvents.OnFileOpenDialog, AddressOf FileUIEvents_OnFileOpenDialog
+            myFileUIEvents = Nothing ' Release object
 
             ' Release object.
             myInventor = Nothing
