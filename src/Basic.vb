@@ -447,11 +447,11 @@ Public Class Basic
             Dim oUserParameter As Inventor.UserParameter = Nothing
             Dim oPartDoc As Inventor.PartDocument = TryCast(oDoc, Inventor.PartDocument)
             If Not oPartDoc Is Nothing Then
-                WriteUserParameter(oPartDoc, sParameterName, dParameterValue, oUnits, bExportParameter, sComment, bShowUnits, sPrecision)
+                oUserParameter = WriteUserParameter(oPartDoc, sParameterName, dParameterValue, oUnits, bExportParameter, sComment, bShowUnits, sPrecision)
             End If
             Dim oAssyDoc As Inventor.AssemblyDocument = TryCast(oDoc, Inventor.AssemblyDocument)
             If Not oAssyDoc Is Nothing Then
-                WriteUserParameter(oAssyDoc, sParameterName, dParameterValue, oUnits, bExportParameter, sComment, bShowUnits, sPrecision)
+                oUserParameter = WriteUserParameter(oAssyDoc, sParameterName, dParameterValue, oUnits, bExportParameter, sComment, bShowUnits, sPrecision)
             End If
             Dim oDrawDoc As Inventor.DrawingDocument = TryCast(oDoc, Inventor.DrawingDocument)
             If Not oDrawDoc Is Nothing Then
