@@ -48,12 +48,6 @@ Public Class NameValueMap
     Private ReadOnly myNames As New List(Of String)
     Private ReadOnly myValues As New List(Of Object)
 
-    Public ReadOnly Property Count As Integer
-        Get
-            Return myNames.Count
-        End Get
-    End Property
-
     Public Sub Add(ByVal name As String, ByVal value As Object)
         myNames.Add(name)
         myValues.Add(value)
