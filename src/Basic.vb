@@ -83,13 +83,13 @@ Public Class Basic
     ''' <summary>
     ''' Reads the CodeBase value registered under
     ''' HKEY_CLASSES_ROOT\CLSID\&lt;ClientId&gt;\InprocServer32. myClientId is used verbatim as the
-    ''' key name, so it must match the registered CLSID text exactly. A missing key or value throws
-    ''' and gives "". The key is opened writable, and denied access also ends as "".
+    ''' key name, so it must match the registered CLSID text exactly. A missing key or value gives
+    ''' "". The key is opened read-only.
     ''' </summary>
     Public Function GetRegistryString() As String
         Try
-            Dim KeyHandle As RegistryKey = My.Computer.Registry.ClassesRoot.OpenSubKey("CLSID\" & myClientId & "\InprocServer32", True)
-            Dim Ergebnis As String = KeyHandle.GetValue("CodeBase").ToString
+            Dim KeyHandle As RegistryKey = My.Computer.Registry.ClassesRoot.OpenSubKey("CLSID\" & myClientId & "\InprocServer32")
+            Dim Ergebnis As String = KeyHandle.GetValue("CodeBase", "").ToString
             KeyHandle.Close()
             GetRegistryString = Ergebnis
         Catch ex As Exception

@@ -4,14 +4,15 @@ Friend Class ChangeRequest
     Public Sub New()
     End Sub
 
-    Public Overridable Sub OnExecute(oDocument As Inventor.Document, oContext As Inventor.NameValueMap, bSucceeded As Boolean)
+    Public Overridable Sub OnExecute(oDocument As Inventor.Document, oContext As Inventor.NameValueMap, ByRef bSucceeded As Boolean)
     End Sub
 
     ''' <summary>
-    ''' Each call replaces any earlier processor; it gets this request as parent before Connect, so
-    ''' its events can come back here.
+    ''' Each call first terminates any earlier processor; the new one gets this request as parent
+    ''' before Connect, so its events can come back here.
     ''' </summary>
     Public Sub Execute(oApplication As Inventor.Application, oChangeDefinition As Object, oDocument As Inventor._Document)
+        Terminate()
         myChangeProcessor = New ChangeProcessor
         myChangeProcessor.SetParentRequest(Me)
         myChangeProcessor.Connect(oApplication, oChangeDefinition, oDocument)

@@ -22,6 +22,7 @@ Partial Friend Class ModOpenDlgCmd
             'done with the modified func so we can end the transaction
             trans.End()
         Catch e As Exception
+            myBasic.MessageBoxError(e.Message & vbCrLf & vbCrLf & e.ToString(), Nothing)
         End Try
     End Sub
 End Class

@@ -21,7 +21,7 @@ Public Class AddInTests
             Assert.Equal(FolderCmdName, Assert.Single(panel.CommandControls.Cast(Of Inventor.CommandControl)).InternalName)
         Next
         Assert.Equal(1, Panels(host, "Part", "id_TabFlatPattern").Count)
-        Assert.False(host.Application.CommandManager.ControlDefinitions("AppFileOpenCmd").Enabled)
+        Assert.True(host.Application.CommandManager.ControlDefinitions("AppFileOpenCmd").Enabled)
     End Sub
 
     <Fact>
@@ -141,8 +141,9 @@ Public Class AddInTests
         Inherits Global.ModDialogFolder.ChangeRequest
         Public Document As Inventor.Document
 
-        Public Overrides Sub OnExecute(oDocument As Inventor.Document, oContext As Inventor.NameValueMap, bSucceeded As Boolean)
+        Public Overrides Sub OnExecute(oDocument As Inventor.Document, oContext As Inventor.NameValueMap, ByRef bSucceeded As Boolean)
             Document = oDocument
+            bSucceeded = False
         End Sub
     End Class
 
@@ -158,5 +159,11 @@ Public Class AddInTests
 
         Assert.Same(document, request.Document)
         Assert.Null(GetType(Global.ModDialogFolder.ChangeRequest).GetField("myChangeProcessor", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(request))
+
+        Dim processor As New Global.ModDialogFolder.ChangeProcessor
+        processor.SetParentRequest(request)
+        Dim succeeded As Boolean = True
+        processor.ChangeProcessorEvents_OnExecute(document, New Inventor.NameValueMap, succeeded)
+        Assert.False(succeeded)
     End Sub
 End Class

@@ -35,9 +35,11 @@ Namespace ModDialogFolder
             ' Initialize AddIn members.
             myInventor = addInSiteObject.Application
             Try
-                ' Hides the built-in open command while the add-in is loaded. The Try lets
-                ' activation continue if the control definition cannot be found.
-                myInventor.CommandManager.ControlDefinitions.Item("AppFileOpenCmd").Enabled = False
+                ' Keeps the built-in open command enabled: a disabled command never starts, so
+                ' OnActivateCommand could not show the replacement dialog in its place. Its own
+                ' dialog is cancelled in FileUIEvents_OnFileOpenDialog. The Try lets activation
+                ' continue if the control definition cannot be found.
+                myInventor.CommandManager.ControlDefinitions.Item("AppFileOpenCmd").Enabled = True
             Catch ex As Exception
             End Try
             ' Created once per activation and handed to every ModOpenDialog built in
@@ -97,7 +99,7 @@ Namespace ModDialogFolder
         ' when the Inventor session is terminated.
         Public Sub Deactivate() Implements Inventor.ApplicationAddInServer.Deactivate
 
-            ' Re-enables the built-in open command that Activate disabled.
+            ' The built-in open command stays enabled once the add-in is unloaded.
             myInventor.CommandManager.ControlDefinitions.Item("AppFileOpenCmd").Enabled = True
             ' The TransactionEvents object must be deleted before shutdown
             myTransactionEvents = Nothing

@@ -233,9 +233,10 @@ Public Class ControlDefinition
 
     ''' <summary>
     ''' Raises OnActivateCommand. The host's own Open command then shows the host's own open
-    ''' dialog and opens the chosen file.
+    ''' dialog and opens the chosen file. A disabled command does not run.
     ''' </summary>
     Public Overridable Sub Execute()
+        If Not Enabled Then Return
         myApplication.UserInputEvents.ActivateCommand(InternalName, New NameValueMap)
         If InternalName = "AppFileOpenCmd" Then
             Dim dialog As FileDialog = Nothing
