@@ -103,13 +103,13 @@ Public Class Basic
     ''' or a negative value returns at once.
     ''' </summary>
     Public Sub Wait(ByVal iMilliseconds As Integer)
-        Dim wParent As New Diagnostics.Stopwatch
-        wParent.Start()
-        Do While wParent.ElapsedMilliseconds < iMilliseconds
+        Dim oStopwatch As New Diagnostics.Stopwatch
+        oStopwatch.Start()
+        Do While oStopwatch.ElapsedMilliseconds < iMilliseconds
             ' Aktualisiert Parent
             Windows.Forms.Application.DoEvents()
         Loop
-        wParent.Stop()
+        oStopwatch.Stop()
     End Sub
 
     ''' <summary>

@@ -56,8 +56,8 @@ Class FolderCmd
             Dim oTrans As Transaction = oTransactionMgr.StartTransaction(Me.myInventor.ActiveDocument, Me.ButtonDefinition.DescriptionText)
 
             myInventor.UserInterfaceManager.UserInteractionDisabled = True
-            Dim oCopay As New Folder(Me.myBasic)
-            oCopay.Execute()
+            Dim oFolder As New Folder(Me.myBasic)
+            oFolder.Execute()
             myInventor.UserInterfaceManager.UserInteractionDisabled = False
 
             oTrans.End()
