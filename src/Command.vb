@@ -81,7 +81,7 @@ Partial MustInherit Class Command
         ' The help file must sit next to the add-in assembly. For example, an assembly at
         ' C:\AddIns\X.dll gives C:\AddIns\ModDialogFolder.chm.
         help.HelpNamespace = myfi.DirectoryName + "\ModDialogFolder.chm"
-        Dim keyword As String = myButtonDefinition.DisplayName.ToString
+        Dim keyword As String = myButtonDefinition.DisplayName
         Try
             System.Windows.Forms.Help.ShowHelp(con, _
             help.HelpNamespace, _

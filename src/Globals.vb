@@ -21,7 +21,7 @@ Public Module Globals
             Dim guidType As GuidAttribute = CType(attributes(0), GuidAttribute)
             ' For example, a GUID a4781f18-279d-4413-8fab-e3774d6d17bc becomes
             ' "{a4781f18-279d-4413-8fab-e3774d6d17bc}".
-            sGuid = "{" & guidType.Value.ToString & "}"
+            sGuid = "{" & guidType.Value & "}"
         Catch
         End Try
         Return sGuid

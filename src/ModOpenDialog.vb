@@ -17,8 +17,6 @@ Friend Class ModOpenDialog
         ' Any failure while building, showing or opening ends in the error message below instead
         ' of reaching the caller.
         Try
-            Dim currDocName As String = ""
-
             'create the dialog
             myInventor.CreateFileDialog(myFileDialog)
 
@@ -88,9 +86,8 @@ Friend Class ModOpenDialog
             'open file if selected
             If Not myFileDialog.FileName = "" Then
                 ' True opens the document visibly, as a window the user can work in.
-                currDocName = myFileDialog.FileName
                 'this opens the document and shows it - simple, hu?!
-                myInventor.Documents.Open(currDocName, True)
+                myInventor.Documents.Open(myFileDialog.FileName, True)
             End If
 
         Catch exc As Exception

@@ -13,7 +13,7 @@ Partial Friend Class ModOpenDlgCmd
             Dim transMgr As Inventor.TransactionManager = myInventor.TransactionManager
             ' The transaction is bound to the active edit document and named after the button's
             ' description text.
-            Dim trans As Inventor.Transaction = transMgr.StartTransaction(myInventor.ActiveEditDocument, DirectCast(ButtonDefinition, Inventor.ButtonDefinitionObject).DescriptionText)
+            Dim trans As Inventor.Transaction = transMgr.StartTransaction(myInventor.ActiveEditDocument, ButtonDefinition.DescriptionText)
             'start modified func to create the ModOpenDialog
             Dim currDialog As New ModOpenDialog(myBasic)
             ' Execute shows its own errors in a message box and does not rethrow them, so End is
